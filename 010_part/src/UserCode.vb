@@ -3,7 +3,7 @@ Imports Foxtable
 
 
 ''' <summary>
-''' Each customer name is also the name of a yes/no column in 商品管理, so these handlers keep that
+''' Each customer name is also the name of a price column in 商品管理, so these handlers keep that
 ''' column in step with the name.
 ''' </summary>
 Public Module UserCode
@@ -11,10 +11,16 @@ Public Module UserCode
     Public Sub DataColChanging(ByVal e As Foxtable.DataColEventArgs)
         '请在此处编写事件代码
         If e.DataCol.Name = "客户名称" Then
+            If e.NewValue Is Nothing OrElse e.NewValue.Trim = "" Then
+                MessageBox.Show("不要直接清空客户名称,请删除或者直接改名")
+
+                e.Cancel = True
+                Exit Sub
+            End If
             e.NewValue = e.NewValue.Trim
             Select Case e.NewValue
                 ' These names cannot be used because the customer's name becomes a column in 商品管理.
-                Case "商品类别", "商品名称", "商品单位", "保质期"
+                Case "商品类别", "商品名称", "商品单位", "质保期"
                     e.Cancel = True
                     MessageBox.Show("禁止使用程序自带 名称: " & e.NewValue)
                     Exit Sub
@@ -51,12 +57,6 @@ Public Module UserCode
 
             Next
 
-            If e.NewValue Is Nothing Then
-                MessageBox.Show("不要直接清空客户名称,请删除或者直接改名")
-
-                e.Cancel = True
-                Exit Sub
-            End If
             ' 检查客户名称存在性
             If e.DataTable.SQLFind("客户名称='" & e.NewValue & "'") IsNot Nothing Then
                 MessageBox.Show("数据库已存在客户   " & e.NewValue)
@@ -122,7 +122,7 @@ Public Module UserCode
             End If
 
 
-            myBuilder.Tables("商品管理").AddColumn(e.DataRow("客户名称"), ADOXType.Boolean, 16)
+            myBuilder.Tables("商品管理").AddColumn(e.DataRow("客户名称"), ADOXType.Double, 16)
 
         Catch ex As System.Exception
         End Try

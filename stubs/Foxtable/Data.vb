@@ -21,7 +21,7 @@ Namespace Foxtable
     ''' <summary>The stored rows: one DataSet file, written back after every change.</summary>
     Friend Class Db
         Public Shared Current As Db
-        ' The numbers the database gives a master row when it is first stored.
+        ' The numbers the database gives a master row when it is first stored (derived from _Identify).
         Private Shared ReadOnly Given As New Dictionary(Of String, String) From {{"主订单", "订单号"}, {"采购单", "采购单号"}}
         Public ReadOnly Path As String
         Public ReadOnly Data As New SD.DataSet
@@ -67,6 +67,11 @@ Namespace Foxtable
                 If Given.ContainsKey(name) AndAlso target.IsNull(Given(name)) Then
                     target(Given(name)) = CInt(target("_Identify")).ToString("000000")
                     raw(Given(name)) = target(Given(name))
+                End If
+                ' The creation date defaults to the day the row is first stored.
+                If st.Columns.Contains("建单日期") AndAlso target.IsNull("建单日期") Then
+                    target("建单日期") = Date.Today
+                    raw("建单日期") = target("建单日期")
                 End If
             End If
             Write()
@@ -600,7 +605,6 @@ Namespace Foxtable
     End Class
 
     Public Enum ADOXType
-        [Boolean]
         [Double]
     End Enum
 
@@ -626,7 +630,7 @@ Namespace Foxtable
         End Sub
         Public Sub AddColumn(ByVal name As String, ByVal type As ADOXType, Optional ByVal size As Integer = 0)
             If St.Columns.Contains(name) Then Throw New ArgumentException("列已存在: " & name)
-            St.Columns.Add(name, If(type = ADOXType.Boolean, GetType(Boolean), GetType(Double)))
+            St.Columns.Add(name, GetType(Double))
             Db.Current.Write()
         End Sub
         Public Sub DeleteColumn(ByVal name As String)

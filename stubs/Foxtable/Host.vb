@@ -46,9 +46,9 @@ Namespace Foxtable
         End Function
 
         ''' <summary>Calls a handler; its own exception comes out unwrapped.</summary>
-        Friend Function Invoke(ByVal m As MethodInfo, ByVal args As Object()) As Object
+        Friend Function Invoke(ByVal m As MethodInfo, ByVal args As Object(), Optional ByVal target As Object = Nothing) As Object
             Try
-                Return m.Invoke(Nothing, args)
+                Return m.Invoke(target, args)
             Catch ex As TargetInvocationException
                 System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
                 Return Nothing
@@ -236,7 +236,8 @@ Namespace Foxtable
                             If tv.Handlers.ContainsKey("AfterCheck") Then CallHandler(tv.Handlers("AfterCheck"), New TreeViewEventArgs(n, f))
                         End If
                     Case "add"
-                        OO_00oOO.Tables(a(1)).AddNew()
+                        FocusedTable = OO_00oOO.Tables(a(1))
+                        FocusedTable.AddNew()
                     Case "edit"
                         Dim t = OO_00oOO.Tables(a(1))
                         Select1(t, CInt(a(2)), a(3))
@@ -309,17 +310,20 @@ Namespace Foxtable
                 Return
             End If
             Dim type = PartType(GlobalPart)
-            Dim target As Object = Nothing
             Dim methodName = name
             If name.Contains(".") Then
                 type = type.GetNestedType(name.Split("."c)(0))
                 methodName = name.Split("."c)(1)
-                Dim factory = type.GetMethods(BindingFlags.Public Or BindingFlags.Static).First(Function(m) m.ReturnType Is type AndAlso m.GetParameters().Length = 0)
-                target = factory.Invoke(Nothing, Nothing)
             End If
-            Dim mi = type.GetMethods().First(Function(m) m.Name.Equals(methodName, StringComparison.OrdinalIgnoreCase) AndAlso
-                m.GetParameters().Count(Function(p) Not p.IsOptional AndAlso Not p.ParameterType.IsByRef) <= args.Length)
+            Dim mi = type?.GetMethods().FirstOrDefault(Function(m) m.Name.Equals(methodName, StringComparison.OrdinalIgnoreCase))
+            If mi Is Nothing Then Throw New ArgumentException("没有此函数: " & name)
+            Dim target As Object = Nothing
+            If Not mi.IsStatic Then
+                target = type.GetMethods(BindingFlags.Public Or BindingFlags.Static).First(Function(m) m.ReturnType Is type AndAlso m.GetParameters().Length = 0).Invoke(Nothing, Nothing)
+            End If
             Dim ps = mi.GetParameters()
+            ' Words beyond the parameters belong to the last one, e.g. call StrToTitleCase hello world.
+            If args.Length > ps.Length AndAlso ps.Length > 0 Then args = args.Take(ps.Length - 1).Concat({String.Join(" ", args.Skip(ps.Length - 1))}).ToArray()
             Dim values(ps.Length - 1) As Object
             For i = 0 To ps.Length - 1
                 Dim pt = If(ps(i).ParameterType.IsByRef, ps(i).ParameterType.GetElementType(), ps(i).ParameterType)
@@ -331,7 +335,7 @@ Namespace Foxtable
                     values(i) = If(pt.IsValueType, Activator.CreateInstance(pt), Nothing)
                 End If
             Next
-            Dim result = Invoke(mi, values)
+            Dim result = Invoke(mi, values, target)
             If mi.ReturnType IsNot GetType(Void) Then Out.WriteLine("[Result] " & Describe(result))
             For i = 0 To ps.Length - 1
                 If ps(i).ParameterType.IsByRef Then Out.WriteLine("[ByRef] " & ps(i).Name & "=" & Describe(values(i)))
