@@ -1,5 +1,6 @@
 ' 011: the project's own events (J1-J3).
 Imports System.IO
+Imports Foxtable
 Imports Xunit
 
 Public Class ProjectTests
@@ -10,6 +11,27 @@ Public Class ProjectTests
         Assert.True(File.Exists(Path.Combine(data, "mdb.mdb")))
         Assert.True(File.Exists(Path.Combine(data, "采购单.xls")))
         Assert.True(File.Exists(Path.Combine(data, "打印模版.xls")))
-        Assert.Equal("db", Foxtable.Connections(0).Name)
+        Assert.Equal("db", Connections(0).Name)
+    End Sub
+
+    <Fact>
+    Public Sub J2_DocumentTablesLoadEmptyTheOthersWhole()
+        Dim s As New Session
+        s.SeedOrder()
+        Host.Open(Path.Combine(s.Folder, "Project"))
+        Assert.Single(s.Stored("主订单"))
+        Assert.Empty(DataTables("主订单").DataRows)
+        Assert.Empty(DataTables("订单明细").DataRows)
+        Assert.Empty(DataTables("价格历史").DataRows)
+        Assert.Single(DataTables("客户管理").DataRows)
+        Assert.Single(DataTables("商品管理").DataRows)
+    End Sub
+
+    <Fact>
+    Public Sub J3_LicenceCheckEndsTheProgramOnlyWhileTheFormIsOpen()
+        Assert.Contains("[Form 导航] opened", Session.Program("show 导航" & vbLf))
+        Dim output = Session.Program("node 导航 导航树 程序注册" & vbLf & "show 导航" & vbLf)
+        Assert.Contains("[Exit]", output)
+        Assert.DoesNotContain("[Form 导航]", output)
     End Sub
 End Class

@@ -38,9 +38,24 @@ Public Class Session
         Return Log.ToString()
     End Function
 
+    ''' <summary>A customer 张三, a supplier 老王 and the product 蔬菜\白菜\斤 priced 12.5 and 8.</summary>
+    Public Sub Seed()
+        Run("add 客户管理", "edit 客户管理 0 客户名称 张三", "save 客户管理",
+            "add 供应商管理", "edit 供应商管理 0 客户名称 老王", "save 供应商管理", "click 客户管理 刷新商品管理",
+            "add 商品管理", "edit 商品管理 0 商品类别 蔬菜", "edit 商品管理 0 商品名称 白菜", "edit 商品管理 0 商品单位 斤",
+            "edit 商品管理 0 张三 12.5", "edit 商品管理 0 老王 8", "save 商品管理")
+    End Sub
+
+    ''' <summary>Seed, then an order of 张三 holding the product, its line saved.</summary>
+    Public Sub SeedOrder()
+        Seed()
+        Run("node 导航 导航树 订单管理", "add 主订单", "edit 主订单 0 客户名称 张三", "save 主订单",
+            "open 批量选择", "check 批量选择 TreeView1 蔬菜 on", "click 批量选择 批量添加明细")
+    End Sub
+
     ''' <summary>The stored rows of a table matching the filter.</summary>
-    Public Function Stored(ByVal table As String, Optional ByVal filter As String = "") As List(Of DataRow)
-        Return OO_00oOO.DataTables(table).SQLSelect(filter)
+    Public Function Stored(ByVal table As String, Optional ByVal filter As String = "", Optional ByVal sort As String = "") As List(Of DataRow)
+        Return OO_00oOO.DataTables(table).SQLSelect(filter, sort)
     End Function
 
     ''' <summary>Runs the program itself on standard input; returns what it printed.</summary>
