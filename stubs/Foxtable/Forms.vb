@@ -101,6 +101,15 @@ Namespace Foxtable.WinForm
                 Return List.Count
             End Get
         End Property
+        ''' <summary>These nodes and all below them, depth first.</summary>
+        Friend Function All() As List(Of TreeNode)
+            Dim l As New List(Of TreeNode)
+            For Each n In List
+                l.Add(n)
+                l.AddRange(n.Nodes.All())
+            Next
+            Return l
+        End Function
         Public Function GetEnumerator() As IEnumerator(Of TreeNode) Implements IEnumerable(Of TreeNode).GetEnumerator
             Return New List(Of TreeNode)(List).GetEnumerator()
         End Function
@@ -145,12 +154,7 @@ Namespace Foxtable.WinForm
         ''' <summary>Every node below this one, as a snapshot.</summary>
         Public ReadOnly Property AllNodes As List(Of TreeNode)
             Get
-                Dim l As New List(Of TreeNode)
-                For Each n In Nodes.List
-                    l.Add(n)
-                    l.AddRange(n.AllNodes)
-                Next
-                Return l
+                Return Nodes.All()
             End Get
         End Property
 
@@ -174,12 +178,7 @@ Namespace Foxtable.WinForm
         ''' <summary>Every node, as a snapshot, so nodes may be deleted while looping.</summary>
         Public ReadOnly Property AllNodes As List(Of TreeNode)
             Get
-                Dim l As New List(Of TreeNode)
-                For Each n In Nodes.List
-                    l.Add(n)
-                    l.AddRange(n.AllNodes)
-                Next
-                Return l
+                Return Nodes.All()
             End Get
         End Property
 

@@ -35,10 +35,7 @@ Namespace Foxtable
             Me.Grid = grid
         End Sub
         Friend Function Names() As List(Of String)
-            Dim present As New List(Of String)
-            For Each c As SD.DataColumn In Grid.DataTable.Raw.Columns
-                If Not c.ColumnName.StartsWith("_") Then present.Add(c.ColumnName)
-            Next
+            Dim present = Grid.DataTable.DataCols.Select(Function(c) c.Name).ToList()
             Dim l = Grid.Order.Where(Function(n) present.Contains(n)).ToList()
             l.AddRange(present.Where(Function(n) Not l.Contains(n)))
             Return l
