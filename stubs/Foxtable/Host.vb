@@ -204,7 +204,8 @@ Namespace Foxtable
         Public Function Run(ByVal line As String) As Boolean
             Dim a = line.Trim().Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
             If a.Length = 0 Then Return True
-            Dim rest = Function(n As Integer) String.Join(" ", a.Skip(n))
+            ' The rest of the line after n words, its own spaces kept.
+            Dim rest = Function(n As Integer) If(a.Length <= n, "", System.Text.RegularExpressions.Regex.Replace(line.TrimStart(), "^(?:\S+\s){" & n & "}", ""))
             Try
                 Select Case a(0).ToLowerInvariant()
                     Case "quit"
