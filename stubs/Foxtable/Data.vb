@@ -117,11 +117,6 @@ Namespace Foxtable
                 Return New DataCol(Owner.Raw.Columns(name))
             End Get
         End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List().Count
-            End Get
-        End Property
         Public Function Contains(ByVal name As String) As Boolean
             Return Owner.Raw.Columns.Contains(name) AndAlso Not name.StartsWith("_")
         End Function
@@ -498,7 +493,6 @@ Namespace Foxtable
 
     Public Class Connection
         Public Property Name As String
-        Public Property ConnectionString As String
     End Class
 
     Public Class ConnectionCollection
@@ -584,7 +578,7 @@ Namespace Foxtable
             Dim sort = String.Join(",", Groups.Names.Select(Function(g) "[" & g & "]"))
             Dim byKey As New Dictionary(Of String, SD.DataRow)
             For Each r In src.Select(If(Filter, ""), sort, SD.DataViewRowState.CurrentRows)
-                Dim key = String.Join(ChrW(1), Groups.Names.Select(Function(g) CStr(r(g).ToString())))
+                Dim key = String.Join(ChrW(1), Groups.Names.Select(Function(g) r(g).ToString()))
                 If Not byKey.ContainsKey(key) Then
                     Dim nr = result.NewRow()
                     For Each g In Groups.Names

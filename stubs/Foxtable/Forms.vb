@@ -96,11 +96,6 @@ Namespace Foxtable.WinForm
             List.Add(n)
             Return n
         End Function
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
         ''' <summary>These nodes and all below them, depth first.</summary>
         Friend Function All() As List(Of TreeNode)
             Dim l As New List(Of TreeNode)
@@ -132,12 +127,6 @@ Namespace Foxtable.WinForm
             Me.Owner = owner
             Nodes = New TreeNodes(Me)
         End Sub
-
-        Public ReadOnly Property Text As String
-            Get
-                Return Name
-            End Get
-        End Property
 
         Public ReadOnly Property Level As Integer
             Get

@@ -56,11 +56,6 @@ Namespace Foxtable
                 Return Get1(Names()(index))
             End Get
         End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Names().Count
-            End Get
-        End Property
         Public Function Contains(ByVal name As String) As Boolean
             Return Names().Contains(name, StringComparer.OrdinalIgnoreCase)
         End Function

@@ -138,7 +138,7 @@ Namespace Foxtable
             RaiseProject("BeforeConnectOuterDataSource", ce)
             Dim source = ce.ConnectionString.Split(";"c).Select(Function(s) s.Split({"="c}, 2)).First(Function(s) s(0).Trim().Equals("Data Source", StringComparison.OrdinalIgnoreCase))(1)
             Db.Current = New Db(PathOf(source.Trim()))
-            OO_00oOO.TheConnections.List.Add(New Connection With {.Name = ce.ConnectionName, .ConnectionString = ce.ConnectionString})
+            OO_00oOO.TheConnections.List.Add(New Connection With {.Name = ce.ConnectionName})
             For Each t In TableParts.Keys
                 OO_00oOO.DataTables.Load(t)
             Next
