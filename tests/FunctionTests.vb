@@ -45,14 +45,19 @@ Public Class FunctionTests
     End Sub
 
     <Fact>
-    Public Sub F4_PrintPreviewOfAnOrder()
+    Public Sub F4_PrintPreviewOfTheTickedOrder()
         Dim s As New Session
-        s.SeedOrder()
+        s.Seed()
+        s.Run("edit 客户管理 0 联系人 小张", "edit 客户管理 0 联系电话 123", "save 客户管理", "node 导航 导航树 订单管理",
+              "add 主订单", "add 主订单", "edit 主订单 1 客户名称 张三", "save 主订单",
+              "open 批量选择", "check 批量选择 TreeView1 蔬菜 on", "click 批量选择 批量添加明细")
         Assert.Contains("[MessageBox] : 无....", s.Run("call 打印预览"))
-        Dim output = s.Run("tick 主订单 0 on", "call 打印预览")
-        Assert.Contains("[PrintPreview] " & Path.Combine(s.Folder, "Project", "Reports", "000001.xls") & " (protected)", output)
-        Assert.Contains("客户名称=张三", output)
-        Assert.Contains("商品名称=白菜", output)
+        Dim output = s.Run("tick 主订单 1 on", "call 打印预览")
+        Assert.Contains("[PrintPreview] " & Path.Combine(s.Folder, "Project", "Reports", "000002.xls") & " (protected)", output)
+        Assert.Contains("联系人=小张", output)
+        Assert.Contains("联系电话=123", output)
+        Assert.Contains("订单号=000002 商品类别=蔬菜 商品名称=白菜", output)
+        Assert.DoesNotContain("000001", output)
     End Sub
 
     <Fact>
@@ -68,6 +73,12 @@ Public Class FunctionTests
         Assert.Contains("[Process] 打开 " & Path.Combine(reports, "000002.xls"), output)
         Assert.Contains("联系人=", File.ReadAllText(Path.Combine(reports, "000001.xls")))
         Assert.Contains("商品名称=白菜", File.ReadAllText(Path.Combine(reports, "000001.xls")))
+        ' The program itself: the real message box answered No, then Yes by default.
+        Dim boxes = Session.Program("node 导航 导航树 订单管理" & vbLf & "add 主订单" & vbLf & "tick 主订单 0 on" & vbLf & "answer No" & vbLf &
+            "call 生成送货单" & vbLf & "call 生成送货单" & vbLf).Split({"[MessageBox] 提示: 当前选中有: 1 个订单,是否继续?"}, StringSplitOptions.None)
+        Assert.Equal(3, boxes.Length)
+        Assert.DoesNotContain("[Process]", boxes(1))
+        Assert.Contains("[Process]", boxes(2))
     End Sub
 
     <Fact>

@@ -8,7 +8,8 @@ Public Class OrderTests
         Dim s As New Session
         s.Seed()
         Dim output = s.Run("node 导航 导航树 订单管理", "add 主订单", "edit 主订单 0 客户名称 张三", "edit 主订单 0 客户名称 李四")
-        Assert.Contains("客户管理里面无此: 李四", output)
+        Assert.Contains("[MessageBox] : 客户管理里面无此: 李四", output)
+        Assert.Contains("[MessageBox] : 客户管理里面无此: 李四", Session.Program("node 导航 导航树 订单管理" & vbLf & "add 主订单" & vbLf & "edit 主订单 0 客户名称 李四" & vbLf))
         Assert.Equal("张三", Tables("主订单").Rows(0)("客户名称"))
         s.Run("edit 主订单 0 客户名称")
         Assert.True(Tables("主订单").Rows(0).IsNull("客户名称"))

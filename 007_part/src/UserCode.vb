@@ -166,7 +166,7 @@ Public Module UserCode
             Return 1
         End If
 
-        For Each dr As Foxtable.DataRow In DataTables("主订单").DataRows
+        For Each dr As Foxtable.Row In rowList
 
             Dim excelapp As Microsoft.Office.Interop.Excel.ApplicationClass
             Dim mbr As New Foxtable.XLS.Book("d:\ct送鲜生数据文件\打印模版.xls")

@@ -325,13 +325,3 @@ Namespace Foxtable.XLS
     End Class
 
 End Namespace
-
-''' <summary>The host's message box: printed as [MessageBox] caption: text, answered with the next
-''' queued answer, else OK or Yes.</summary>
-Public Class MessageBox
-    Public Shared Function Show(ByVal text As String, Optional ByVal caption As String = "", Optional ByVal buttons As MessageBoxButtons = MessageBoxButtons.OK, Optional ByVal icon As MessageBoxIcon = MessageBoxIcon.None) As DialogResult
-        Foxtable.Host.Out.WriteLine("[MessageBox] " & caption & ": " & text)
-        If Foxtable.Host.Answers.Count > 0 Then Return Foxtable.Host.Answers.Dequeue()
-        Return If(buttons = MessageBoxButtons.YesNo OrElse buttons = MessageBoxButtons.YesNoCancel, DialogResult.Yes, DialogResult.OK)
-    End Function
-End Class

@@ -16,7 +16,9 @@ Namespace Foxtable
                 Return Console.Out
             End Get
         End Property
+        ''' <summary>Answers for the parts' message boxes (Windows Forms' own), queued by the answer command.</summary>
         Friend ReadOnly Answers As New Queue(Of DialogResult)
+        <ThreadStatic> Private BoxWatch As System.Windows.Forms.Timer
         Friend FocusedTable As Table
         Private ReadOnly Parts As New Dictionary(Of String, Type)
         Private ReadOnly TableParts As New Dictionary(Of String, String)
@@ -73,12 +75,32 @@ Namespace Foxtable
             Return Invoke(Method(FunctionMap(name)(0), FunctionMap(name)(1)), New Object() {args})
         End Function
 
+        ''' <summary>Starts, on the thread that runs the commands, a timer that ticks inside an open message
+        ''' box's own modal loop: the box is printed as [MessageBox] caption: text and closed with the
+        ''' next queued answer, else OK or Yes, which is what MessageBox.Show returns to the part.</summary>
+        Private Sub WatchBoxes()
+            If BoxWatch IsNot Nothing Then Return
+            BoxWatch = New System.Windows.Forms.Timer With {.Interval = 50}
+            AddHandler BoxWatch.Tick, AddressOf AnswerBox
+            BoxWatch.Start()
+        End Sub
+
+        Private Sub AnswerBox(ByVal sender As Object, ByVal e As EventArgs)
+            For Each box In Application.OpenForms.Cast(Of System.Windows.Forms.Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.DialogResult = DialogResult.None).ToList()
+                Dim field = Function(name As String) box.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)
+                Out.WriteLine("[MessageBox] " & box.Text & ": " & CStr(field("msgbox_text")))
+                Dim buttons = CType(field("msgbox_buttons"), MessageBoxButtons)
+                box.DialogResult = If(Answers.Count > 0, Answers.Dequeue(), If(buttons = MessageBoxButtons.YesNo OrElse buttons = MessageBoxButtons.YesNoCancel, DialogResult.Yes, DialogResult.OK))
+            Next
+        End Sub
+
         Private Function Attr(ByVal x As XElement, ByVal name As String) As String
             Return If(x.Attribute(name)?.Value, "")
         End Function
 
         ''' <summary>Opens the project the way the host does.</summary>
         Public Sub Open(ByVal folder As String)
+            WatchBoxes()
             Dim zh As New CultureInfo("zh-CN")
             Threading.Thread.CurrentThread.CurrentCulture = zh
             Threading.Thread.CurrentThread.CurrentUICulture = zh
@@ -202,6 +224,7 @@ Namespace Foxtable
 
         ''' <summary>Runs one command line as the user's action; then the timer ticks.</summary>
         Public Function Run(ByVal line As String) As Boolean
+            WatchBoxes()
             Dim a = line.Trim().Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
             If a.Length = 0 Then Return True
             ' The rest of the line after n words, its own spaces kept.
