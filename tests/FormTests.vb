@@ -100,6 +100,9 @@ Public Class FormTests
         Assert.Equal({"000001", "白菜", "12.5", "0"}, {line("订单号"), line("商品名称"), CStr(line("商品单价")), line("质保期")})
         Dim tv As WinForm.TreeView = Forms("批量选择").Controls("TreeView1")
         Assert.DoesNotContain(tv.AllNodes, Function(n) n.Level = 2)
+        s.Run("close 批量选择", "add 商品管理", "edit 商品管理 1 商品类别 蔬菜", "edit 商品管理 1 商品名称 萝卜", "edit 商品管理 1 商品单位 斤",
+              "save 商品管理", "open 批量选择", "edit 商品管理 1 商品单位 箱", "save 商品管理", "check 批量选择 TreeView1 蔬菜 on", "click 批量选择 批量添加明细")
+        Assert.Single(s.Stored("订单明细"))
         s.Run("node 导航 导航树 采购单管理", "add 采购单", "add 采购单", "open 生成采购单选择", "check 生成采购单选择 TreeView1 蔬菜 on", "click 生成采购单选择 确认生成")
         Assert.Equal("000002", s.Stored("采购明细", "商品名称='白菜'").Single()("采购单号"))
     End Sub

@@ -50,6 +50,7 @@ Public Class GlobalCodeTests
         Assert.Equal("[Result] 零伍", Result("CCNumber 5"))
         Assert.Equal("[Result] 壹仟贰佰叁拾肆元伍角陆分", Result("CUMoney 1234.56"))
         Assert.Equal("[Result] 壹万零伍", Result("CUNumber 10005"))
+        Assert.Equal("[Result] 壹兆零伍仟陆佰柒拾捌万壹仟贰佰叁拾肆", Result("CUNumber 1000056781234"))
         Assert.Equal("[Result] 叁点零伍", Result("CUNumber 3.05"))
         Assert.Equal("[Result] 柒", Result("CUDigit 7"))
         Assert.Equal("[Result] 肆伍", Result("CUNUM 45"))
@@ -91,6 +92,7 @@ Public Class GlobalCodeTests
     Public Sub U11_MD5()
         Assert.Equal("[Result] 900150983cd24fb0d6963f7d28e17f72", Result("MD5 abc 32"))
         Assert.Equal("[Result] 3cd24fb0d6963f7d", Result("MD5 abc 16"))
+        Assert.Equal("[Result] 615db57aa314529aaa0fbe95b3e95bd3", Result("MD5 张三 32"))
     End Sub
 
     <Fact>

@@ -11,6 +11,8 @@ Public Class OrderLineTests
         Assert.Single(s.Stored("价格历史", "客户名称='张三'"))
         s.Run("edit 订单明细 0 商品单价 13", "save 订单明细")
         Assert.Equal(13.0, s.Stored("价格历史", "客户名称='张三'", "价格 desc")(0)("价格"))
+        s.Run("delete 主订单 0", "add 订单明细", "edit 订单明细 0 商品单价 5", "save 订单明细", "edit 订单明细 0 商品单价 6", "save 订单明细")
+        Assert.Equal(6.0, s.Stored("订单明细").Single()("商品单价"))
     End Sub
 
     <Fact>

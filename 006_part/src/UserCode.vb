@@ -99,8 +99,9 @@ Public Module UserCode
                     row(cols(i)) = arr(i)
                 Next
                 Dim dr As Foxtable.DataRow = dt.Find("商品类别='" & row.Item("商品类别") & "' And 商品名称='" & row.Item("商品名称") & "' and 商品单位='" & row.Item("商品单位") & "'") '查找符合条件的第一行
-                ' When the product is not found, the row already added above keeps only its three
-                ' product columns filled. Its tree node is also not deleted and stays selectable.
+                ' When the product is not found, the row added above is deleted again, so no line
+                ' without its order is saved. Its tree node is not deleted and stays selectable.
+                If dr Is Nothing Then row.Delete()
                 If dr Is Nothing Then Continue For  '如果商品品名找不到,跳过并循环下一个
                 row.Item("质保期") = dr.Item("质保期")  '赋值质保期
                 row.Item("订单号") = 订单号
@@ -227,6 +228,7 @@ Public Module UserCode
                     row(cols(i)) = arr(i)
                 Next
                 Dim dr As Foxtable.DataRow = dt.Find("商品类别='" & row.Item("商品类别") & "' And 商品名称='" & row.Item("商品名称") & "' and 商品单位='" & row.Item("商品单位") & "'") '查找符合条件的第一行
+                If dr Is Nothing Then row.Delete()
                 If dr Is Nothing Then Continue For  '如果商品品名找不到,跳过并循环下一个
                 row.Item("质保期") = dr.Item("质保期")  '赋值质保期
                 row.Item("订单号") = 订单号

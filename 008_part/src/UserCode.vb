@@ -416,6 +416,7 @@ Public Module UserCode
                     upStr = ConvertThousand(tempStr)
                 Else
 
+                    curStr = ""
                     If (lngVal > 0) Then
                         curStr = ConvertThousand(tempStr) & CNUM(loopcount - 2)
                     End If
@@ -917,14 +918,14 @@ ExitZero:
 
 #Region "MD5加密"
     ''' <summary>
-    ''' Text is encoded as ASCII before hashing, so every non-ASCII character becomes '?' and
-    ''' different Chinese strings can hash the same. Code 16 returns bytes 4 to 11, the middle 16
+    ''' Text is encoded as UTF-8 before hashing, so ASCII text hashes as its plain bytes and
+    ''' Chinese text keeps every character. Code 16 returns bytes 4 to 11, the middle 16
     ''' hex characters of the 32-character form; any other Code returns all 32.
     ''' </summary>
     Function MD5(strSource As String, Code As Short) As String
         Dim sor As Byte()
         Dim result As Byte()
-        Dim enc As New System.Text.ASCIIEncoding()
+        Dim enc As New System.Text.UTF8Encoding()
         Dim md5Hasher As System.Security.Cryptography.HashAlgorithm = CType(System.Security.Cryptography.CryptoConfig.CreateFromName("MD5"), System.Security.Cryptography.HashAlgorithm)
         Dim strResult As String = ""
 

@@ -168,8 +168,8 @@ Public Module UserCode
         myBuilder.Close()
 
 
-        If e.DataRow.RowState <> Foxtable.DataRowState.Deleted Then
-            ' The database row is matched by _identify.
+        If e.DataRow.RowState <> Foxtable.DataRowState.Added Then
+            ' A row never stored has no database row; a stored one is matched by _identify.
             e.DataTable.SQLDeleteFor("[_identify]=" & e.DataRow("_identify"))
         End If
     End Sub

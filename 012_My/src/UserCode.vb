@@ -27,7 +27,9 @@ Public Module UserCode
         dr("商品类别") = e.DataRow("商品类别")
         dr("商品名称") = e.DataRow("商品名称")
         dr("商品单位") = e.DataRow("商品单位")
-        dr("客户名称") = Tables("主订单").Current("客户名称")
+        ' The customer is that of the line's own order, not of whichever order is current.
+        Dim order As Foxtable.DataRow = DataTables("主订单").SQLFind("订单号='" & FilterText(e.DataRow("订单号")) & "'")
+        If order IsNot Nothing Then dr("客户名称") = order("客户名称")
         dr("价格日期") = Date.Now
         dr("价格") = e.DataRow("商品单价")
 
