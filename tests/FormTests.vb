@@ -141,6 +141,8 @@ Public Class FormTests
         Assert.True(Tables("商品管理").Cols("李四").Visible)
         Assert.Equal("李四", Tables("主订单").Cols("客户名称").ComboList)
         Assert.Equal("老李", Tables("采购明细").Cols("供应商").ComboList)
+        ' A customer saved without a name has no price column.
+        Assert.DoesNotContain("[Error]", s.Run("add 客户管理", "save 客户管理", "click 客户管理 刷新商品管理"))
     End Sub
 
     <Fact>

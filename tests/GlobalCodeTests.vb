@@ -35,6 +35,7 @@ Public Class GlobalCodeTests
         Assert.Equal("[Result] 贰零贰肆年拾贰月贰拾伍日", Result("CUDate 2024-12-25"))
         Assert.Equal("[Result] 二○二四年十二月二十五日", Result("CLDate 2024-12-25"))
         Assert.Equal("[Result] 贰零贰叁年零壹月壹拾伍日", Result("CCDate 2023-01-15"))
+        Assert.Equal("[Result] 贰零贰叁年零壹拾月零贰拾日", Result("CCDate 2023-10-20"))
     End Sub
 
     <Fact>

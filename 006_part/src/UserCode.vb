@@ -47,7 +47,7 @@ Public Module UserCode
         For Each r As Row In OO_00oOO.Tables("采购明细").Rows
             ' Products already on a purchase line are removed, so the tree offers only products
             ' not yet added.
-            dt.DeleteFor("商品类别='" & r.Item("商品类别") & "' and 商品名称='" & r.Item("商品名称") & "' and 商品单位='" & r.Item("商品单位") & "'")
+            dt.DeleteFor("商品类别='" & Replace(r.Item("商品类别") & "", "'", "''") & "' and 商品名称='" & Replace(r.Item("商品名称") & "", "'", "''") & "' and 商品单位='" & Replace(r.Item("商品单位") & "", "'", "''") & "'")
         Next
 
         ' When every product is already used, the form closes before BuildTree runs. Exit Sub
@@ -98,7 +98,7 @@ Public Module UserCode
                 For i As Integer = 0 To cols.Length - 1
                     row(cols(i)) = arr(i)
                 Next
-                Dim dr As Foxtable.DataRow = dt.Find("商品类别='" & row.Item("商品类别") & "' And 商品名称='" & row.Item("商品名称") & "' and 商品单位='" & row.Item("商品单位") & "'") '查找符合条件的第一行
+                Dim dr As Foxtable.DataRow = dt.Find("商品类别='" & Replace(row.Item("商品类别") & "", "'", "''") & "' And 商品名称='" & Replace(row.Item("商品名称") & "", "'", "''") & "' and 商品单位='" & Replace(row.Item("商品单位") & "", "'", "''") & "'") '查找符合条件的第一行
                 ' When the product is not found, the row added above is deleted again, so no line
                 ' without its order is saved. Its tree node is not deleted and stays selectable.
                 If dr Is Nothing Then row.Delete()
@@ -227,7 +227,7 @@ Public Module UserCode
                 For i As Integer = 0 To cols.Length - 1
                     row(cols(i)) = arr(i)
                 Next
-                Dim dr As Foxtable.DataRow = dt.Find("商品类别='" & row.Item("商品类别") & "' And 商品名称='" & row.Item("商品名称") & "' and 商品单位='" & row.Item("商品单位") & "'") '查找符合条件的第一行
+                Dim dr As Foxtable.DataRow = dt.Find("商品类别='" & Replace(row.Item("商品类别") & "", "'", "''") & "' And 商品名称='" & Replace(row.Item("商品名称") & "", "'", "''") & "' and 商品单位='" & Replace(row.Item("商品单位") & "", "'", "''") & "'") '查找符合条件的第一行
                 If dr Is Nothing Then row.Delete()
                 If dr Is Nothing Then Continue For  '如果商品品名找不到,跳过并循环下一个
                 row.Item("质保期") = dr.Item("质保期")  '赋值质保期
@@ -297,12 +297,12 @@ Public Module UserCode
             For Each r As Row In OO_00oOO.Tables("订单明细").Rows
                 ' The products removed here follow the current MainTable. Any other main table
                 ' leaves the full product list in the tree.
-                dt.DeleteFor("商品类别='" & r.Item("商品类别") & "' and 商品名称='" & r.Item("商品名称") & "' and 商品单位='" & r.Item("商品单位") & "'")
+                dt.DeleteFor("商品类别='" & Replace(r.Item("商品类别") & "", "'", "''") & "' and 商品名称='" & Replace(r.Item("商品名称") & "", "'", "''") & "' and 商品单位='" & Replace(r.Item("商品单位") & "", "'", "''") & "'")
             Next
 
         ElseIf OO_00oOO.MainTable.Name = "采购单" Then
             For Each r As Row In OO_00oOO.Tables("采购明细").Rows
-                dt.DeleteFor("商品类别='" & r.Item("商品类别") & "' and 商品名称='" & r.Item("商品名称") & "' and 商品单位='" & r.Item("商品单位") & "'")
+                dt.DeleteFor("商品类别='" & Replace(r.Item("商品类别") & "", "'", "''") & "' and 商品名称='" & Replace(r.Item("商品名称") & "", "'", "''") & "' and 商品单位='" & Replace(r.Item("商品单位") & "", "'", "''") & "'")
             Next
         End If
 
@@ -745,7 +745,9 @@ Public Module UserCode
         command.CommandText = "select 客户名称,合作中 from {客户管理}"
         Dim dt = command.ExecuteReader(False)
         For Each r As Foxtable.DataRow In dt.DataRows
-            ' Customers marked 合作中 get their price column shown. All others are hidden.
+            ' Customers marked 合作中 get their price column shown. All others are hidden; a customer
+            ' with no price column is skipped.
+            If OO_00oOO.Tables("商品管理").Cols.Contains(r.Item("客户名称")) = False Then Continue For
             If r.Item("合作中") = True Then
                 OO_00oOO.Tables("商品管理").Cols.Item(r.Item("客户名称")).Visible = True
             Else

@@ -218,7 +218,7 @@ Public Module UserCode
         If Month < 10 Then
             strMonth = "零" + CNUM(Month)
         ElseIf Month = 10 Then
-            strMonth = "壹拾"
+            strMonth = "零壹拾"
         Else
             strMonth = "壹拾" & CNUM(Month Mod 10)
         End If
@@ -226,8 +226,8 @@ Public Module UserCode
         '处理天数
         If Day < 10 Then
             strDay = "零" + CNUM(Day)
-        ElseIf Day < 10 Then
-            strDay = "零" + CNUM(10)
+        ElseIf Day Mod 10 = 0 Then
+            strDay = "零" + Mid(CNUM, Day \ 10 + 1, 1) & "拾"
         Else
             ' Mid is 1-based, so digit n is at n+1. For 2023-01-15 the result is 贰零贰叁年零壹月壹拾伍日.
             strDay = Mid(CNUM, Day \ 10 + 1, 1) & "拾"
@@ -467,7 +467,7 @@ ExitZero:
             End If
             ' CUNUM takes an Integer, so the decimal string loses its leading zeros on conversion;
             ' they are written out separately just above. For example "3.05" gives 叁点零伍.
-            upStr = upStr + CUNUM(xsStr)
+            If xsStr.TrimStart("0"c) > "" Then upStr = upStr + CUNUM(xsStr)
         End If
 
         Return upStr
@@ -579,6 +579,7 @@ ExitZero:
         StrSet(3) = " Million "
         StrSet(4) = " Billion "
         StrSet(5) = " Trillion "
+        StrSet(6) = " Quadrillion "
 
         ' The length is checked before trimming, and a failure shows a message box as well as
         ' returning an empty string.
@@ -1062,10 +1063,10 @@ ExitZero:
                 For Each objMo As Management.ManagementObject In colMoHws
                     Dim CpuName As String = objMo.Item(WindowsAPIKeys.Name.ToString()).ToString
                     ' Only the first processor is read. For a name such as "Model-X100 CPU @
-                    ' 3.20GHz" the key is "Model处理器" and the value is " 3.20GHz". Any failure,
-                    ' including a name with no '@', leaves the dictionary empty.
+                    ' 3.20GHz" the key is "Model处理器" and the value is " 3.20GHz"; a name with no
+                    ' '@' gives an empty value. Any failure leaves the dictionary empty.
                     Dim strs() As String = CpuName.Split("@"c)
-                    strResult.Add(strs(0).Split("-"c)(0) & "处理器", strs(1))
+                    strResult.Add(strs(0).Split("-"c)(0) & "处理器", If(strs.Length > 1, strs(1), ""))
                     Exit For
                 Next
             Catch

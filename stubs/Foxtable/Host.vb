@@ -368,7 +368,8 @@ Namespace Foxtable
 
         Private Function Describe(ByVal v As Object) As String
             If TypeOf v Is IDictionary Then
-                Return String.Join(", ", From kv In DirectCast(v, IDictionary).Cast(Of DictionaryEntry)() Select kv.Key & "=" & kv.Value)
+                Dim d = DirectCast(v, IDictionary)
+                Return String.Join(", ", From k In d.Keys.Cast(Of Object)() Select k & "=" & d(k))
             End If
             Return Text(v)
         End Function
