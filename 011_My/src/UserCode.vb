@@ -9,7 +9,7 @@ End Namespace
 
 Public Module UserCode
 
-    Public Sub AieGhNsjLOIn8syTi(ByVal e As Foxtable.BeforeConnectOuterDataSourceEventArgs) '连接到外部数据库
+    Public Sub BeforeConnectOuterDataSource(ByVal e As Foxtable.BeforeConnectOuterDataSourceEventArgs) '连接到外部数据库
         ' Files are copied only when missing, so existing data and templates are never
         ' overwritten.
         If Not FileSys.FileExists("d:\ct送鲜生数据文件\mdb.mdb") Then
@@ -27,9 +27,8 @@ Public Module UserCode
         e.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=d:\ct送鲜生数据文件\mdb.mdb;Persist Security Info=False"
     End Sub
 
-    Public Sub ArkrqvKqaMjdLM6mc(ByVal e As Foxtable.BeforeLoadOuterTableEventArgs) '当加载表时，过滤数据
-        Dim str As String = e.DataTableName
-        Select Case str
+    Public Sub BeforeLoadOuterTable(ByVal e As Foxtable.BeforeLoadOuterTableEventArgs) '当加载表时，过滤数据
+        Select Case e.DataTableName
             Case "价格历史", "主订单", "订单明细", "采购单", "采购明细", "记录明细键"
                 ' Only rows with a null [_Identify] are loaded, so these tables open empty.
                 e.SelectString = "Select * From {" + e.DataTableName + "} Where [_Identify] Is Null"
