@@ -9,7 +9,7 @@ Imports System.Text
 
 Public Module UserCode
 
-    Function AZugzR1Mq27sveHDh(ByVal Args() As Object)
+    Function 删除保存操作(ByVal Args() As Object)
         Dim ActionType As String = CStr(Args(0)) '参数1
         Dim TableName As String = CStr(Args(1)) '参数2
         If ActionType = "增加" Then
@@ -26,7 +26,7 @@ Public Module UserCode
         End If
     End Function
 
-    Function A1zdeWsY5srCxWS4V(ByVal Args() As Object)
+    Function 查询(ByVal Args() As Object)
 
         Dim xlbl As String = Forms("主订单").Controls("ComboBox1").text
         Dim sjbh As String
@@ -60,7 +60,7 @@ Public Module UserCode
         DataTables("主订单").Load(True)
     End Function
 
-    Function AkHzXeh0dKM8mEfHS(ByVal Args() As Object)
+    Function 生成采购单(ByVal Args() As Object)
         Dim sl As New StringBuilder()
         Dim ddbh As String
         For Each dr As Row In Tables("主订单").Rows
@@ -155,7 +155,7 @@ Public Module UserCode
 
     End Function
 
-    Function ALAmJ0iXm3vpIrTNk(ByVal Args() As Object)
+    Function 打印预览(ByVal Args() As Object)
 
         '打印记录表
         Dim rowList As List(Of Foxtable.Row) = Tables("主订单").GetCheckedRows()
@@ -213,7 +213,7 @@ Public Module UserCode
 
     End Function
 
-    Function A1GQqLsRKqpbkYzSg(ByVal Args() As Object)
+    Function 生成送货单(ByVal Args() As Object)
 
         '打印记录表
         Dim zddname As String
@@ -271,7 +271,7 @@ Public Module UserCode
         Next
     End Function
 
-    Function AOuFnq4yCIC2UNtw7(ByVal Args() As Object)
+    Function 生成采购单导出EXCEL(ByVal Args() As Object)
 
         '打印记录表
         Dim zddname As String
@@ -318,7 +318,7 @@ Public Module UserCode
 
     End Function
 
-    Function AbtHz0J6W1E42B7ov(ByVal Args() As Object)
+    Function 采购单查询(ByVal Args() As Object)
 
         Dim clbh As String = ""
         Dim dyrq As String = ""
