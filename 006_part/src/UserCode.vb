@@ -23,8 +23,6 @@ Public Module UserCode
     ' 主订单 隐藏复选框
     Public Sub 主订单隐藏复选框_FormClosing(ByVal e As Foxtable.FormEventArgs)
         OO_00oOO.Tables("主订单").ShowCheckBox = False
-        OO_00oOO.Tables("主订单").ShowCheckBox = False
-        OO_00oOO.Tables("主订单").ShowCheckBox = False
     End Sub
 
     ' 用户管理 保存
@@ -40,8 +38,6 @@ Public Module UserCode
         Dim dt As Foxtable.DataTable = command.ExecuteReader(False)
         Dim tv As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView1") '获取窗体中的treeview控件
         tv.Nodes.Clear()  '树清空
-        ''========待添加的菜单,不用添加了==============
-        Dim addPm As New Dictionary(Of String, String)
 
         '去除已在采购明细中的产品
         For Each r As Row In OO_00oOO.Tables("采购明细").Rows
@@ -266,14 +262,11 @@ Public Module UserCode
 
     ' 主订单 窗体打开时加载下拉
     Public Sub 订单下拉加载_FormOpened(ByVal e As Foxtable.FormEventArgs)
-        Dim name = e.Form.Controls("ComboBox1")
         ' Descending order puts the newest order numbers first.
-        name.Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("订单号", "", "订单号 desc")
-        Dim name1 = e.Form.Controls("ComboBox2")
-        name1.Combolist = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "", "")
-        Dim name2 = e.Form.Controls("ComboBox3")
+        e.Form.Controls("ComboBox1").Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("订单号", "", "订单号 desc")
+        e.Form.Controls("ComboBox2").Combolist = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "", "")
         ' Stripping " 00:00:00" shows dates without the midnight time part.
-        name2.Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("建单日期", "", "建单日期 desc").Replace(" 00:00:00", "")
+        e.Form.Controls("ComboBox3").Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("建单日期", "", "建单日期 desc").Replace(" 00:00:00", "")
     End Sub
 
     ' 批量选择 窗体打开时生成树结构
@@ -288,8 +281,6 @@ Public Module UserCode
         Dim dt As Foxtable.DataTable = command.ExecuteReader
         Dim tv As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView1") '获取窗体中的treeview控件
         tv.Nodes.Clear()  '树清空
-        ''========待添加的菜单,不用添加了==============
-        Dim addPm As New Dictionary(Of String, String)
 
         '主订单添加采购单 多表联动时
         If OO_00oOO.MainTable.Name = "主订单" Then
@@ -323,12 +314,9 @@ Public Module UserCode
         OO_00oOO.DataTables("主订单").Save()
         OO_00oOO.DataTables("订单明细").Save()
         '重新加载下拉
-        Dim name = e.Form.Controls("ComboBox1")
-        name.Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("订单号", "", "订单号 desc")
-        Dim name1 = e.Form.Controls("ComboBox2")
-        name1.Combolist = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "", "")
-        Dim name2 = e.Form.Controls("ComboBox3")
-        name2.Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("建单日期", "", "建单日期 desc").Replace(" 00:00:00", "")
+        e.Form.Controls("ComboBox1").Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("订单号", "", "订单号 desc")
+        e.Form.Controls("ComboBox2").Combolist = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "", "")
+        e.Form.Controls("ComboBox3").Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("建单日期", "", "建单日期 desc").Replace(" 00:00:00", "")
     End Sub
 
     ' 树形布局 - 展开
@@ -370,9 +358,9 @@ Public Module UserCode
         Next
         ' The two source types need different boolean literals in the filter. Any other SourceType
         ' leaves the drop-down unchanged.
-        If OO_00oOO.DataTables("供应商管理").SourceType = 1 Then  '重新加载下拉
+        If OO_00oOO.DataTables("供应商管理").SourceType = enumSourceType.Access Then  '重新加载下拉
             OO_00oOO.Tables("采购明细").Cols("供应商").ComboList = OO_00oOO.DataTables("供应商管理").SQLGetComboListString("客户名称", "合作中=true", "") '重新设置ComboBox的下拉列表
-        ElseIf OO_00oOO.DataTables("供应商管理").SourceType = 2 Then
+        ElseIf OO_00oOO.DataTables("供应商管理").SourceType = enumSourceType.SQLServer Then
             OO_00oOO.Tables("采购明细").Cols("供应商").ComboList = OO_00oOO.DataTables("供应商管理").SQLGetComboListString("客户名称", "合作中=1", "")
         End If
     End Sub
@@ -396,9 +384,9 @@ Public Module UserCode
 
         ' The filter uses true or 1 depending on the source type. Only customers marked 合作中 appear
         ' in the 主订单 drop-down.
-        If OO_00oOO.DataTables("客户管理").SourceType = 1 Then  '重新加载下拉
+        If OO_00oOO.DataTables("客户管理").SourceType = enumSourceType.Access Then  '重新加载下拉
             OO_00oOO.Tables("主订单").Cols("客户名称").ComboList = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "合作中=true", "") '重新设置ComboBox的下拉列表
-        ElseIf OO_00oOO.DataTables("客户管理").SourceType = 2 Then
+        ElseIf OO_00oOO.DataTables("客户管理").SourceType = enumSourceType.SQLServer Then
             OO_00oOO.Tables("主订单").Cols("客户名称").ComboList = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "合作中=1", "")
         End If
     End Sub
@@ -410,8 +398,6 @@ Public Module UserCode
 
     ' 采购单 隐藏复选框
     Public Sub 采购单隐藏复选框_FormClosing(ByVal e As Foxtable.FormEventArgs)
-        OO_00oOO.Tables("采购单").ShowCheckBox = False
-        OO_00oOO.Tables("采购单").ShowCheckBox = False
         OO_00oOO.Tables("采购单").ShowCheckBox = False
     End Sub
 
@@ -631,11 +617,9 @@ Public Module UserCode
 
     ' 采购单 窗体打开时加载下拉和记录明细键的列
     Public Sub 采购单窗口_FormOpened(ByVal e As Foxtable.FormEventArgs)
-        Dim name = e.Form.Controls("ComboBox1")
-        name.Combolist = OO_00oOO.DataTables("采购单").SQLGetComboListString("采购单号", "", "采购单号 desc")
-        Dim name1 = e.Form.Controls("ComboBox2")
+        e.Form.Controls("ComboBox1").Combolist = OO_00oOO.DataTables("采购单").SQLGetComboListString("采购单号", "", "采购单号 desc")
         ' Stripping " 00:00:00" shows the creation dates without a time part.
-        name1.Combolist = OO_00oOO.DataTables("采购单").SQLGetComboListString("建单日期", "", "建单日期 desc").Replace(" 00:00:00", "")
+        e.Form.Controls("ComboBox2").Combolist = OO_00oOO.DataTables("采购单").SQLGetComboListString("建单日期", "", "建单日期 desc").Replace(" 00:00:00", "")
         ' Each column is created as String if it is missing, then moved to position i, so the grid
         ' follows this array order.
         Dim cols() As String = {"订单号", "客户名称", "建单日期", "商品类别", "商品名称", "商品单位", "商品单价", "预定数量", "客户备注", "实际数量", "送货备注"}
@@ -649,9 +633,9 @@ Public Module UserCode
                 OO_00oOO.Tables("记录明细键").Cols(cols(i)).AllowEdit = False
             End If
         Next
-        If OO_00oOO.DataTables("供应商管理").SourceType = 1 Then  '重新加载下拉
+        If OO_00oOO.DataTables("供应商管理").SourceType = enumSourceType.Access Then  '重新加载下拉
             OO_00oOO.Tables("采购明细").Cols("供应商").ComboList = OO_00oOO.DataTables("供应商管理").SQLGetComboListString("客户名称", "合作中=true", "")
-        ElseIf OO_00oOO.DataTables("供应商管理").SourceType = 2 Then
+        ElseIf OO_00oOO.DataTables("供应商管理").SourceType = enumSourceType.SQLServer Then
             OO_00oOO.Tables("采购明细").Cols("供应商").ComboList = OO_00oOO.DataTables("供应商管理").SQLGetComboListString("客户名称", "合作中=1", "")
         End If
     End Sub
@@ -684,12 +668,9 @@ Public Module UserCode
     ' 主订单 删除时保存并刷新下拉
     Public Sub 主订单删除后保存(ByVal e As Foxtable.ControlEventArgs)
         OO_00oOO.Functions.Execute("删除保存操作", "删除", "主订单")
-        Dim name = e.Form.Controls("ComboBox1")
-        name.Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("订单号", "", "订单号 desc")
-        Dim name1 = e.Form.Controls("ComboBox2")
-        name1.Combolist = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "", "")
-        Dim name2 = e.Form.Controls("ComboBox3")
-        name2.Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("建单日期", "", "建单日期 desc").Replace(" 00:00:00", "")
+        e.Form.Controls("ComboBox1").Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("订单号", "", "订单号 desc")
+        e.Form.Controls("ComboBox2").Combolist = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "", "")
+        e.Form.Controls("ComboBox3").Combolist = OO_00oOO.DataTables("主订单").SQLGetComboListString("建单日期", "", "建单日期 desc").Replace(" 00:00:00", "")
     End Sub
 
     Public Sub 未用按钮4_Click(ByVal e As Foxtable.ControlEventArgs)
@@ -702,9 +683,9 @@ Public Module UserCode
         OO_00oOO.DataTables("客户管理").Save()
         OO_00oOO.DataTables.Unload("商品管理")
         OO_00oOO.DataTables.Load("商品管理")
-        If OO_00oOO.DataTables("客户管理").SourceType = 1 Then  '重新加载下拉
+        If OO_00oOO.DataTables("客户管理").SourceType = enumSourceType.Access Then  '重新加载下拉
             OO_00oOO.Tables("主订单").Cols("客户名称").ComboList = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "合作中=true", "")
-        ElseIf OO_00oOO.DataTables("客户管理").SourceType = 2 Then
+        ElseIf OO_00oOO.DataTables("客户管理").SourceType = enumSourceType.SQLServer Then
             OO_00oOO.Tables("主订单").Cols("客户名称").ComboList = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "合作中=1", "")
         End If
     End Sub
@@ -716,9 +697,9 @@ Public Module UserCode
         OO_00oOO.DataTables("供应商管理").Save()
         OO_00oOO.DataTables.Unload("商品管理")
         OO_00oOO.DataTables.Load("商品管理")
-        If OO_00oOO.DataTables("供应商管理").SourceType = 1 Then  '重新加载下拉
+        If OO_00oOO.DataTables("供应商管理").SourceType = enumSourceType.Access Then  '重新加载下拉
             OO_00oOO.Tables("采购明细").Cols("供应商").ComboList = OO_00oOO.DataTables("供应商管理").SQLGetComboListString("客户名称", "合作中=true", "")
-        ElseIf OO_00oOO.DataTables("供应商管理").SourceType = 2 Then
+        ElseIf OO_00oOO.DataTables("供应商管理").SourceType = enumSourceType.SQLServer Then
             OO_00oOO.Tables("采购明细").Cols("供应商").ComboList = OO_00oOO.DataTables("供应商管理").SQLGetComboListString("客户名称", "合作中=1", "")
         End If
     End Sub
@@ -756,9 +737,9 @@ Public Module UserCode
             End If
         Next
 
-        If OO_00oOO.DataTables("客户管理").SourceType = 1 Then  '重新加载下拉
+        If OO_00oOO.DataTables("客户管理").SourceType = enumSourceType.Access Then  '重新加载下拉
             OO_00oOO.Tables("主订单").Cols("客户名称").ComboList = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "合作中=true", "") '重新设置ComboBox的下拉列表
-        ElseIf OO_00oOO.DataTables("客户管理").SourceType = 2 Then
+        ElseIf OO_00oOO.DataTables("客户管理").SourceType = enumSourceType.SQLServer Then
             OO_00oOO.Tables("主订单").Cols("客户名称").ComboList = OO_00oOO.DataTables("客户管理").SQLGetComboListString("客户名称", "合作中=1", "")
         End If
     End Sub
