@@ -26,9 +26,6 @@ Public Module UserCode
 	End Sub
 
 	Public Sub BeforeSaveDataRow(ByVal e As Foxtable.DataRowEventArgs)
-		Dim sCateg As String = e.DataRow("商品类别")
-		Dim sName As String = e.DataRow("商品名称")
-		Dim sUnit As String = e.DataRow("商品单位")
 		If e.DataRow.IsNull("供应商") Then
 		Else
 			If e.DataRow.IsNull("采购单价") Then

@@ -102,8 +102,8 @@ Public Module UserCode
         For k = 0 To N
             a = Math.Floor(a1)
             a1 = a1 - a
-            mint = CLng(m * a) + lastm
-            b = CLng(x * a) + lastB
+            mint = m * a + lastm
+            b = x * a + lastB
             lastm = m
             lastB = x
             m = mint
@@ -294,8 +294,7 @@ Public Module UserCode
 
         If Str = "" Then Return Nothing
 
-        Dim chars As Char() = {"."c}
-        strparts = Str.Split(chars)
+        strparts = Str.Split("."c)
 
         ' A position of 0 or more counts integer digits from the right, starting with units at 0.
         ' The position just past the highest digit gets Symbol. For "123.4": 0 gives '3', 3 gives
@@ -352,8 +351,7 @@ Public Module UserCode
             Return Nothing
         End If
 
-        Dim chars As Char() = {"."c}
-        parts = str.Split(chars)
+        parts = str.Split("."c)
 
         '取小数点后面2位
         If parts.Length = 1 OrElse Val(parts(1)) = 0 Then
@@ -1056,7 +1054,6 @@ ExitZero:
         Public Function GetCPU() As Dictionary(Of String, String)
             Dim strResult As New Dictionary(Of String, String)
             Try
-                Dim str As String = String.Empty
                 Dim clsHw As System.Management.ManagementClass = _
                     New Management.ManagementClass(WindowsAPIType.Win32_Processor.ToString())
                 Dim colMoHws As System.Management.ManagementObjectCollection = clsHw.GetInstances()
@@ -1125,7 +1122,6 @@ ExitZero:
             Dim strResult As String = String.Empty
             Dim strSizeResult As New Text.StringBuilder
             Try
-                Dim str As String = String.Empty
                 Dim clsHw As System.Management.ManagementClass = _
                     New Management.ManagementClass(WindowsAPIType.win32_DiskDrive.ToString())
                 Dim colMoHws As System.Management.ManagementObjectCollection = clsHw.GetInstances()
@@ -1147,7 +1143,6 @@ ExitZero:
             '查询失败：电脑主板没有设置相关序列以至不能获取此信息
             Dim strResult As String = "查询失败"
             Try
-                Dim str As String = String.Empty
                 Dim clsHw As System.Management.ManagementClass = _
                     New Management.ManagementClass(WindowsAPIType.Win32_ComputerSystemProduct.ToString())
                 Dim colMoHws As System.Management.ManagementObjectCollection = clsHw.GetInstances()
@@ -1165,7 +1160,6 @@ ExitZero:
             ' the first monitor is read.
             Dim strResult As String = "1920*1080"
             Try
-                Dim str As String = String.Empty
                 Dim clsHw As System.Management.ManagementClass = _
                     New Management.ManagementClass(WindowsAPIType.Win32_DesktopMonitor.ToString())
                 Dim colMoHws As System.Management.ManagementObjectCollection = clsHw.GetInstances()
@@ -1204,7 +1198,6 @@ ExitZero:
         Public Function GetOS_Version() As String
             Dim strResult As String = "Windows 10"
             Try
-                Dim str As String = String.Empty
                 Dim clsHw As System.Management.ManagementClass = _
             New Management.ManagementClass(WindowsAPIType.Win32_OperatingSystem.ToString())
                 Dim colMoHws As System.Management.ManagementObjectCollection = clsHw.GetInstances()

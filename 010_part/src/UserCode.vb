@@ -45,10 +45,8 @@ Public Module UserCode
             ' Char.IsLetter accepts Chinese characters, so only spaces, punctuation and symbols
             ' are refused.
             For i = 0 To e.NewValue.length - 1
-                Dim ii = e.NewValue
-                If Not Char.IsLetter(ii(i)) Then
-                    Dim k = e.NewValue
-                    If Not Char.IsNumber(k(i)) Then
+                If Not Char.IsLetter(e.NewValue(i)) Then
+                    If Not Char.IsNumber(e.NewValue(i)) Then
                         MessageBox.Show("客户名称只能包含,中文,字母,数字")
                         e.Cancel = True
                         Exit Sub

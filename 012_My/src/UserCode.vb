@@ -5,11 +5,6 @@ Public Module UserCode
 
     Sub BeforeSaveDataRow(e As Foxtable.DataRowEventArgs)
         Dim dr As Foxtable.DataRow
-        Dim 商品类别, 商品名称, 商品单位 As String
-
-        商品类别 = e.DataRow("商品类别")
-        商品名称 = e.DataRow("商品名称")
-        商品单位 = e.DataRow("商品单位")
 
         If e.DataRow.IsNull("商品单价") Then Exit Sub
 
