@@ -1,10 +1,10 @@
-' 010: events of 客户管理 and 供应商管理 (K1-K4).
+' 010: events of 客户管理 and 供应商管理.
 Imports Foxtable
 Imports Xunit
 
 Public Class CustomerTests
     <Fact>
-    Public Sub K1_CustomerNameRules()
+    Public Sub CustomerNameRules()
         Dim s As New Session
         s.Seed()
         s.Run("add 客户管理")
@@ -20,7 +20,7 @@ Public Class CustomerTests
     End Sub
 
     <Fact>
-    Public Sub K2_SavedCustomerGetsAPriceColumn()
+    Public Sub SavedCustomerGetsAPriceColumn()
         Dim s As New Session
         s.Seed()
         s.Run("add 客户管理", "edit 客户管理 1 客户名称 李四", "save 客户管理", "click 客户管理 刷新商品管理", "edit 商品管理 0 李四 12.5")
@@ -32,14 +32,14 @@ Public Class CustomerTests
     End Sub
 
     <Fact>
-    Public Sub K3_NewCustomerIsActive()
+    Public Sub NewCustomerIsActive()
         Dim s As New Session
         s.Run("add 供应商管理")
         Assert.True(Tables("供应商管理").Rows(0)("合作中"))
     End Sub
 
     <Fact>
-    Public Sub K4_DeletedCustomerLosesItsColumn()
+    Public Sub DeletedCustomerLosesItsColumn()
         Dim s As New Session
         s.Seed()
         s.Run("delete 客户管理 0")

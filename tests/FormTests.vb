@@ -1,11 +1,11 @@
-' 006: form events (N1-N12), through the controls Project.xml binds them to.
+' 006: form events, through the controls Project.xml binds them to.
 Imports System.IO
 Imports Foxtable
 Imports Xunit
 
 Public Class FormTests
     <Fact>
-    Public Sub N1_NavigationOpensFormsAndSetsMainTable()
+    Public Sub NavigationOpensFormsAndSetsMainTable()
         Dim s As New Session
         s.Run("node 导航 导航树 商品管理")
         Assert.True(Forms("商品管理").Opened)
@@ -19,7 +19,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub N2_SaveButtons()
+    Public Sub SaveButtons()
         Dim s As New Session
         s.Seed()
         s.Run("node 导航 导航树 订单管理", "add 主订单", "edit 主订单 0 客户名称 张三", "click 主订单 订单保存刷新下拉",
@@ -34,7 +34,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub N3_CheckBoxesWhileOpenAndTicking()
+    Public Sub CheckBoxesWhileOpenAndTicking()
         Dim s As New Session
         s.Run("add 主订单", "add 主订单", "add 采购单", "node 导航 导航树 订单管理", "click 主订单 主订单全选")
         Assert.True(Tables("主订单").ShowCheckBox)
@@ -49,7 +49,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub N4_OrderFormFillsItsCombos()
+    Public Sub OrderFormFillsItsCombos()
         Dim s As New Session
         s.Seed()
         s.Run("add 主订单", "add 主订单", "open 主订单")
@@ -59,7 +59,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub N5_PurchaseFormPreparesItsGrids()
+    Public Sub PurchaseFormPreparesItsGrids()
         Dim s As New Session
         s.Seed()
         s.Run("add 供应商管理", "edit 供应商管理 1 客户名称 老李", "edit 供应商管理 1 合作中 False", "save 供应商管理", "add 采购单", "open 采购单")
@@ -73,7 +73,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub N6_ProductPickerTree()
+    Public Sub ProductPickerTree()
         Dim s As New Session
         s.SeedOrder()
         s.Run("close 批量选择", "open 批量选择")
@@ -93,7 +93,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub N7_ConfirmedProductsBecomeLines()
+    Public Sub ConfirmedProductsBecomeLines()
         Dim s As New Session
         s.SeedOrder()
         Dim line = s.Stored("订单明细").Single()
@@ -108,7 +108,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub N8_DeleteAndSaveButtons()
+    Public Sub DeleteAndSaveButtons()
         Dim s As New Session
         s.Seed()
         s.Run("select 商品管理 0 张三", "select 价格历史 0", "answer No", "click 历史价格 价格历史删除")
@@ -124,7 +124,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub N9_DeletingCustomersAndSuppliersRefreshesProducts()
+    Public Sub DeletingCustomersAndSuppliersRefreshesProducts()
         Dim s As New Session
         s.Seed()
         s.Run("add 客户管理", "edit 客户管理 1 客户名称 李四", "edit 客户管理 1 合作中 False", "save 客户管理",
@@ -146,7 +146,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub N10_PriceColumnCheckBoxes()
+    Public Sub PriceColumnCheckBoxes()
         Dim s As New Session
         s.Seed()
         s.Run("add 客户管理", "edit 客户管理 1 客户名称 李四", "edit 客户管理 1 合作中 False", "save 客户管理", "click 客户管理 刷新商品管理",
@@ -159,7 +159,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub N11_SummaryPrintForm()
+    Public Sub SummaryPrintForm()
         Dim s As New Session
         s.SeedOrder()
         s.Run("edit 订单明细 0 预定数量 10", "save 订单明细", "tick 主订单 0 on", "click 主订单 打开送货单打印")
@@ -181,7 +181,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub N12_RowButtonsReadOnlyFrozenAndLogin()
+    Public Sub RowButtonsReadOnlyFrozenAndLogin()
         Dim s As New Session
         s.Run("node 导航 导航树 订单管理", "click 主订单 新增行1", "node 导航 导航树 采购单管理", "click 采购单 新增行2",
               "node 导航 导航树 用户管理", "click 用户管理 新增行3", "select 用户管理 0", "click 用户管理 新增行3", "click 用户管理 删除行")

@@ -1,11 +1,11 @@
-' 007: the project functions (F1-F7), called the way the forms call them.
+' 007: the project functions, called the way the forms call them.
 Imports System.IO
 Imports Foxtable
 Imports Xunit
 
 Public Class FunctionTests
     <Fact>
-    Public Sub F1_AddsARowOrDeletesTheSelectedRows()
+    Public Sub AddsARowOrDeletesTheSelectedRows()
         Dim s As New Session
         For Each name In {"a", "b", "c"}
             s.Run("call 删除保存操作 增加 用户管理")
@@ -16,7 +16,7 @@ Public Class FunctionTests
     End Sub
 
     <Fact>
-    Public Sub F2_QueryLoadsOrdersByNumberCustomerAndDate()
+    Public Sub QueryLoadsOrdersByNumberCustomerAndDate()
         Dim s As New Session
         s.Seed()
         s.Run("node 导航 导航树 订单管理", "add 主订单", "edit 主订单 0 客户名称 张三", "add 主订单", "save 主订单", "click 主订单 查询")
@@ -30,7 +30,7 @@ Public Class FunctionTests
     End Sub
 
     <Fact>
-    Public Sub F3_TickedOrdersBecomeAPurchaseOrder()
+    Public Sub TickedOrdersBecomeAPurchaseOrder()
         Dim s As New Session
         s.SeedOrder()
         Assert.Contains("[Result] 1", s.Run("call 生成采购单"))
@@ -45,7 +45,7 @@ Public Class FunctionTests
     End Sub
 
     <Fact>
-    Public Sub F4_PrintPreviewOfTheTickedOrder()
+    Public Sub PrintPreviewOfTheTickedOrder()
         Dim s As New Session
         s.Seed()
         s.Run("edit 客户管理 0 联系人 小张", "edit 客户管理 0 联系电话 123", "save 客户管理", "node 导航 导航树 订单管理",
@@ -61,7 +61,7 @@ Public Class FunctionTests
     End Sub
 
     <Fact>
-    Public Sub F5_DeliveryNotesAfterYes()
+    Public Sub DeliveryNotesAfterYes()
         Dim s As New Session
         s.SeedOrder()
         s.Run("add 主订单", "edit 主订单 1 客户名称 张三", "save 主订单", "tick 主订单 0 on", "tick 主订单 1 on")
@@ -82,7 +82,7 @@ Public Class FunctionTests
     End Sub
 
     <Fact>
-    Public Sub F6_PurchaseOrderReports()
+    Public Sub PurchaseOrderReports()
         Dim s As New Session
         s.Run("add 采购单", "add 采购单", "tick 采购单 1 on")
         Dim output = s.Run("call 生成采购单导出EXCEL")
@@ -91,7 +91,7 @@ Public Class FunctionTests
     End Sub
 
     <Fact>
-    Public Sub F7_PurchaseOrderQuery()
+    Public Sub PurchaseOrderQuery()
         Dim s As New Session
         s.Run("add 采购单", "add 采购单", "open 采购单", "text 采购单 ComboBox1 000002", "click 采购单 采购单查询")
         Assert.Equal("000002", Tables("采购单").Rows.Single()("采购单号"))

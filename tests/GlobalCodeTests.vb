@@ -1,4 +1,4 @@
-' 008: the global code (U1-U13), called with the start's call command.
+' 008: the global code, called with the start's call command.
 Imports Xunit
 
 Public Class GlobalCodeTests
@@ -9,19 +9,19 @@ Public Class GlobalCodeTests
     End Function
 
     <Fact>
-    Public Sub U1_Pinyin()
+    Public Sub Pinyin()
         Assert.Equal("[Result] zhong guoA", Result("GetPY 中国A"))
         Assert.Equal("[Result] lü", Result("GetPY 绿"))
     End Sub
 
     <Fact>
-    Public Sub U2_Fraction()
+    Public Sub Fraction()
         Assert.Equal("[Result] 3/4", Result("Fract 0.75"))
         Assert.Equal("[Result] 22/7", Result("Fract 3.142857 0.0001"))
     End Sub
 
     <Fact>
-    Public Sub U3_IdentityNumbers()
+    Public Sub IdentityNumbers()
         Assert.Equal("[Result] 1990-03-07 00:00:00", Result("ReadBirthDay 110101199003074514"))
         Assert.Equal("[Result] True", Result("ValidPIN 110101199003074514"))
         Assert.Equal("[Result] False", Result("ValidPIN 110101199003074515"))
@@ -31,7 +31,7 @@ Public Class GlobalCodeTests
     End Sub
 
     <Fact>
-    Public Sub U4_ChineseDates()
+    Public Sub ChineseDates()
         Assert.Equal("[Result] 贰零贰肆年拾贰月贰拾伍日", Result("CUDate 2024-12-25"))
         Assert.Equal("[Result] 二○二四年十二月二十五日", Result("CLDate 2024-12-25"))
         Assert.Equal("[Result] 贰零贰叁年零壹月壹拾伍日", Result("CCDate 2023-01-15"))
@@ -39,7 +39,7 @@ Public Class GlobalCodeTests
     End Sub
 
     <Fact>
-    Public Sub U5_Digit()
+    Public Sub Digit()
         Assert.Equal("[Result] 3", Result("GetDigit 123.4 0"))
         Assert.Equal("[Result] ￥", Result("GetDigit 123.4 3"))
         Assert.Equal("[Result] 4", Result("GetDigit 123.4 -1"))
@@ -47,7 +47,7 @@ Public Class GlobalCodeTests
     End Sub
 
     <Fact>
-    Public Sub U6_ChineseNumbers()
+    Public Sub ChineseNumbers()
         Assert.Equal("[Result] 零伍", Result("CCNumber 5"))
         Assert.Equal("[Result] 壹仟贰佰叁拾肆元伍角陆分", Result("CUMoney 1234.56"))
         Assert.Equal("[Result] 壹万零伍", Result("CUNumber 10005"))
@@ -59,14 +59,14 @@ Public Class GlobalCodeTests
     End Sub
 
     <Fact>
-    Public Sub U7_EnglishNumbers()
+    Public Sub EnglishNumbers()
         Assert.Equal("[Result] One Million Two Hundred And Thirty Four Thousand Five Hundred And Sixty Seven", Result("EUNumber 1234567"))
         Assert.Equal("[Result] Twelve Dollars And Fifty  Cents", Result("EUMoney 12.5"))
         Assert.Contains("[MessageBox] 提示: EUNumber不能转换超过16个有效数字的整数", Result("EUNumber 12345678901234567"))
     End Sub
 
     <Fact>
-    Public Sub U8_StringConversions()
+    Public Sub StringConversions()
         Assert.Equal("[Result] ａｂｃ", Result("StrToWide abc"))
         Assert.Equal("[Result] ABC", Result("StrToNarrow ＡＢＣ"))
         Assert.Equal("[Result] 汉语", Result("StrToSimplified 漢語"))
@@ -75,7 +75,7 @@ Public Class GlobalCodeTests
     End Sub
 
     <Fact>
-    Public Sub U9_Bases()
+    Public Sub Bases()
         Assert.Equal("[Result] 1010", Result("DecToBin 10"))
         Assert.Equal("[Result] FF", Result("DecToHex 255"))
         Assert.Equal("[Result] 10", Result("DecToOct 8"))
@@ -85,19 +85,19 @@ Public Class GlobalCodeTests
     End Sub
 
     <Fact>
-    Public Sub U10_YearsMonthsDays()
+    Public Sub YearsMonthsDays()
         Assert.Equal("[ByRef] y=0" & vbLf & "[ByRef] m=1" & vbLf & "[ByRef] d=1", Result("DateYMD 2020-03-01 2020-01-31").Replace(vbCrLf, vbLf))
     End Sub
 
     <Fact>
-    Public Sub U11_MD5()
+    Public Sub MD5()
         Assert.Equal("[Result] 900150983cd24fb0d6963f7d28e17f72", Result("MD5 abc 32"))
         Assert.Equal("[Result] 3cd24fb0d6963f7d", Result("MD5 abc 16"))
         Assert.Equal("[Result] 615db57aa314529aaa0fbe95b3e95bd3", Result("MD5 张三 32"))
     End Sub
 
     <Fact>
-    Public Sub U12_ComputerInformation()
+    Public Sub ComputerInformation()
         Dim kb = CLng(IO.File.ReadAllLines("/proc/meminfo")(0).Split({" "c}, StringSplitOptions.RemoveEmptyEntries)(1))
         Assert.Equal("[Result] " & Math.Round(kb / 1024 / 1024) & "GB", Result("Computer.GetPhisicalMemory"))
         Assert.Equal("[Result] " & If(Environment.ProcessorCount = 2, "双核", Environment.ProcessorCount & "核"), Result("Computer.GetCPU_Count"))
@@ -108,7 +108,7 @@ Public Class GlobalCodeTests
     End Sub
 
     <Fact>
-    Public Sub U13_ThreadSubHandsOnToAProjectFunction()
+    Public Sub ThreadSubHandsOnToAProjectFunction()
         Assert.Equal("[Error] ArgumentException: 没有此函数: 多线程操作", Result("thread_sub1 x"))
     End Sub
 End Class

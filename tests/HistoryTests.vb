@@ -1,10 +1,10 @@
-' 009: events of 价格历史 (H1-H2).
+' 009: events of 价格历史.
 Imports Foxtable
 Imports Xunit
 
 Public Class HistoryTests
     <Fact>
-    Public Sub H1_DeletedHistoryRowLeavesTheDatabaseAtOnce()
+    Public Sub DeletedHistoryRowLeavesTheDatabaseAtOnce()
         Dim s As New Session
         s.Seed()
         s.Run("select 商品管理 0 张三", "delete 价格历史 0")
@@ -15,7 +15,7 @@ Public Class HistoryTests
     End Sub
 
     <Fact>
-    Public Sub H2_LoadingHistoryRedrawsTheChart()
+    Public Sub LoadingHistoryRedrawsTheChart()
         Dim s As New Session
         s.Seed()
         s.Run("edit 商品管理 0 张三 13", "save 商品管理", "select 商品管理 0 张三")

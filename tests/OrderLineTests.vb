@@ -1,10 +1,10 @@
-' 012: events of 订单明细 (L1-L5).
+' 012: events of 订单明细.
 Imports Foxtable
 Imports Xunit
 
 Public Class OrderLineTests
     <Fact>
-    Public Sub L1_ChangedUnitPriceIsLoggedUnderTheOrdersCustomer()
+    Public Sub ChangedUnitPriceIsLoggedUnderTheOrdersCustomer()
         Dim s As New Session
         s.SeedOrder()
         s.Run("edit 订单明细 0 预定数量 2", "save 订单明细")
@@ -16,7 +16,7 @@ Public Class OrderLineTests
     End Sub
 
     <Fact>
-    Public Sub L2_NewLineGetsItsKey()
+    Public Sub NewLineGetsItsKey()
         Dim s As New Session
         s.Run("add 订单明细")
         Dim key As String = Tables("订单明细").Rows(0)("订单明细键")
@@ -24,7 +24,7 @@ Public Class OrderLineTests
     End Sub
 
     <Fact>
-    Public Sub L3_ProductAndOrderColumnsCannotBeEdited()
+    Public Sub ProductAndOrderColumnsCannotBeEdited()
         Dim s As New Session
         s.SeedOrder()
         For Each c In {"商品类别", "商品名称", "商品单位", "订单号"}
@@ -34,7 +34,7 @@ Public Class OrderLineTests
     End Sub
 
     <Fact>
-    Public Sub L4_TotalsFollowPriceAndQuantities()
+    Public Sub TotalsFollowPriceAndQuantities()
         Dim s As New Session
         s.SeedOrder()
         s.Run("edit 订单明细 0 预定数量 4", "edit 订单明细 0 实际数量 3")
@@ -45,7 +45,7 @@ Public Class OrderLineTests
     End Sub
 
     <Fact>
-    Public Sub L5_MovingToALineShowsItsHistory()
+    Public Sub MovingToALineShowsItsHistory()
         Dim s As New Session
         s.SeedOrder()
         s.Run("open 历史价格", "add 订单明细", "select 订单明细 0")

@@ -1,10 +1,10 @@
-' 002: events of 主订单 (O1-O5).
+' 002: events of 主订单.
 Imports Foxtable
 Imports Xunit
 
 Public Class OrderTests
     <Fact>
-    Public Sub O1_CustomerMustExistButMayBeCleared()
+    Public Sub CustomerMustExistButMayBeCleared()
         Dim s As New Session
         s.Seed()
         Dim output = s.Run("node 导航 导航树 订单管理", "add 主订单", "edit 主订单 0 客户名称 张三", "edit 主订单 0 客户名称 李四")
@@ -16,7 +16,7 @@ Public Class OrderTests
     End Sub
 
     <Fact>
-    Public Sub O2_DeletingAnOrderRemovesItsLines()
+    Public Sub DeletingAnOrderRemovesItsLines()
         Dim s As New Session
         s.SeedOrder()
         s.Run("add 主订单", "save 主订单", "range 主订单 0 0", "click 主订单 主订单删除后保存", "save 主订单")
@@ -26,7 +26,7 @@ Public Class OrderTests
     End Sub
 
     <Fact>
-    Public Sub O3_OrderNumberCannotBeEdited()
+    Public Sub OrderNumberCannotBeEdited()
         Dim s As New Session
         Dim output = s.Run("node 导航 导航树 订单管理", "add 主订单", "edit 主订单 0 订单号 X")
         Assert.Contains("[Refused] 订单号", output)
@@ -34,7 +34,7 @@ Public Class OrderTests
     End Sub
 
     <Fact>
-    Public Sub O4_AddedOrderIsStoredWithItsNumberAndDate()
+    Public Sub AddedOrderIsStoredWithItsNumberAndDate()
         Dim s As New Session
         s.Run("node 导航 导航树 订单管理", "add 主订单", "add 主订单")
         Assert.Equal({"000001", "000002"}, s.Stored("主订单").Select(Function(r) CStr(r("订单号"))))
@@ -42,7 +42,7 @@ Public Class OrderTests
     End Sub
 
     <Fact>
-    Public Sub O5_MovingToAnOrderShowsItAndLoadsItsLines()
+    Public Sub MovingToAnOrderShowsItAndLoadsItsLines()
         Dim s As New Session
         s.SeedOrder()
         s.Run("add 主订单", "select 主订单 0")

@@ -1,10 +1,10 @@
-' 003: events of 商品管理 (G1-G4).
+' 003: events of 商品管理.
 Imports Foxtable
 Imports Xunit
 
 Public Class ProductTests
     <Fact>
-    Public Sub G1_DuplicateProductIsRefused()
+    Public Sub DuplicateProductIsRefused()
         Dim s As New Session
         s.Seed()
         s.Run("add 商品管理", "edit 商品管理 1 商品类别 蔬菜", "edit 商品管理 1 商品名称 白菜")
@@ -18,7 +18,7 @@ Public Class ProductTests
     End Sub
 
     <Fact>
-    Public Sub G2_SavedPricesAreWrittenToHistory()
+    Public Sub SavedPricesAreWrittenToHistory()
         Dim s As New Session
         s.Seed()
         Assert.Equal(2, s.Stored("价格历史").Count)
@@ -32,7 +32,7 @@ Public Class ProductTests
     End Sub
 
     <Fact>
-    Public Sub G3_NewProductStartsAtZero()
+    Public Sub NewProductStartsAtZero()
         Dim s As New Session
         s.Seed()
         s.Run("add 商品管理")
@@ -44,7 +44,7 @@ Public Class ProductTests
     End Sub
 
     <Fact>
-    Public Sub G4_ClickingAPriceShowsItsHistory()
+    Public Sub ClickingAPriceShowsItsHistory()
         Dim s As New Session
         s.Seed()
         s.Run("edit 商品管理 0 张三 13", "save 商品管理", "open 历史价格", "select 商品管理 0 张三")

@@ -1,11 +1,11 @@
-' 011: the project's own events (J1-J3).
+' 011: the project's own events.
 Imports System.IO
 Imports Foxtable
 Imports Xunit
 
 Public Class ProjectTests
     <Fact>
-    Public Sub J1_OpenCreatesTheDataFolderAndConnects()
+    Public Sub OpenCreatesTheDataFolderAndConnects()
         Dim s As New Session
         Dim data = Path.Combine(s.Folder, "d:", "ct送鲜生数据文件")
         Assert.True(File.Exists(Path.Combine(data, "mdb.mdb")))
@@ -15,7 +15,7 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
-    Public Sub J2_DocumentTablesLoadEmptyTheOthersWhole()
+    Public Sub DocumentTablesLoadEmptyTheOthersWhole()
         Dim s As New Session
         s.SeedOrder()
         Host.Open(Path.Combine(s.Folder, "Project"))
@@ -28,7 +28,7 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
-    Public Sub J3_LicenceCheckEndsTheProgramOnlyWhileTheFormIsOpen()
+    Public Sub LicenceCheckEndsTheProgramOnlyWhileTheFormIsOpen()
         Assert.Contains("[Form 导航] opened", Session.Program("show 导航" & vbLf))
         Dim output = Session.Program("node 导航 导航树 程序注册" & vbLf & "show 导航" & vbLf)
         Assert.Contains("[Exit]", output)

@@ -1,4 +1,4 @@
-' 005: events of 采购明细 (C1-C5).
+' 005: events of 采购明细.
 Imports Foxtable
 Imports Xunit
 
@@ -13,7 +13,7 @@ Public Class PurchaseLineTests
     End Function
 
     <Fact>
-    Public Sub C1_SupplierMustExist()
+    Public Sub SupplierMustExist()
         Dim s = WithLine()
         Assert.Contains("供应商管理里面无此: 张三", s.Run("edit 采购明细 0 供应商 张三"))
         Assert.True(Tables("采购明细").Rows(0).IsNull("供应商"))
@@ -22,7 +22,7 @@ Public Class PurchaseLineTests
     End Sub
 
     <Fact>
-    Public Sub C2_ChangedPurchasePriceIsLoggedUnderTheSupplier()
+    Public Sub ChangedPurchasePriceIsLoggedUnderTheSupplier()
         Dim s = WithLine()
         s.Run("edit 采购明细 0 供应商 老王", "save 采购明细", "edit 采购明细 0 采购单价 8", "save 采购明细")
         Assert.Single(s.Stored("价格历史", "客户名称='老王'"))
@@ -32,7 +32,7 @@ Public Class PurchaseLineTests
     End Sub
 
     <Fact>
-    Public Sub C3_SupplierGivesThePriceAndQuantityTheTotal()
+    Public Sub SupplierGivesThePriceAndQuantityTheTotal()
         Dim s = WithLine()
         s.Run("edit 采购明细 0 实采购数 10")
         Assert.Equal(0.0, Tables("采购明细").Rows(0)("总金额"))
@@ -45,7 +45,7 @@ Public Class PurchaseLineTests
     End Sub
 
     <Fact>
-    Public Sub C4_LineNeedsACurrentPurchaseOrder()
+    Public Sub LineNeedsACurrentPurchaseOrder()
         Dim s As New Session
         Assert.Contains("请先建立 采购单", s.Run("add 采购明细"))
         Assert.Empty(Tables("采购明细").Rows)
@@ -54,7 +54,7 @@ Public Class PurchaseLineTests
     End Sub
 
     <Fact>
-    Public Sub C5_ClickingALineShowsItsHistoryAndLinks()
+    Public Sub ClickingALineShowsItsHistoryAndLinks()
         Dim s As New Session
         s.SeedOrder()
         s.Run("edit 订单明细 0 预定数量 10", "save 订单明细", "tick 主订单 0 on", "click 主订单 打开采购单打印", "click 汇总打印 Button1",

@@ -1,4 +1,4 @@
-' 001: events of 采购单 (P1-P3).
+' 001: events of 采购单.
 Imports Foxtable
 Imports Xunit
 
@@ -12,7 +12,7 @@ Public Class PurchaseOrderTests
     End Function
 
     <Fact>
-    Public Sub P1_DeletingAPurchaseOrderRemovesItsLinesAndLinks()
+    Public Sub DeletingAPurchaseOrderRemovesItsLinesAndLinks()
         Dim s = Generated()
         Assert.Single(s.Stored("采购明细"))
         s.Run("delete 采购单 0")
@@ -22,7 +22,7 @@ Public Class PurchaseOrderTests
     End Sub
 
     <Fact>
-    Public Sub P2_AddedPurchaseOrderIsStoredWithItsNumber()
+    Public Sub AddedPurchaseOrderIsStoredWithItsNumber()
         Dim s As New Session
         s.Run("node 导航 导航树 采购单管理", "add 采购单")
         Assert.Equal("000001", s.Stored("采购单")(0)("采购单号"))
@@ -30,7 +30,7 @@ Public Class PurchaseOrderTests
     End Sub
 
     <Fact>
-    Public Sub P3_MovingToAPurchaseOrderLoadsAndRefreshesItsLines()
+    Public Sub MovingToAPurchaseOrderLoadsAndRefreshesItsLines()
         Dim s = Generated()
         s.Run("add 采购单")
         Assert.Empty(DataTables("记录明细键").DataRows)

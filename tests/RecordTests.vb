@@ -1,4 +1,4 @@
-' 004: events of 记录明细键 (R1-R2).
+' 004: events of 记录明细键.
 Imports Foxtable
 Imports Xunit
 
@@ -16,7 +16,7 @@ Public Class RecordTests
     End Function
 
     <Fact>
-    Public Sub R1_SavedRecordLineWritesBackToTheOrderLine()
+    Public Sub SavedRecordLineWritesBackToTheOrderLine()
         Dim s = Linked()
         s.Run("edit 记录明细键 0 实际数量 4", "edit 记录明细键 0 送货备注 少一斤", "save 记录明细键")
         Dim line = s.Stored("订单明细", "商品名称='白菜'").Single()
@@ -26,7 +26,7 @@ Public Class RecordTests
     End Sub
 
     <Fact>
-    Public Sub R2_ClickingARecordLineShowsItsHistory()
+    Public Sub ClickingARecordLineShowsItsHistory()
         Dim s = Linked()
         s.Run("open 历史价格", "select 记录明细键 1", "select 记录明细键 0")
         Assert.Equal(12.5, Tables("价格历史").Rows.Single()("价格"))
