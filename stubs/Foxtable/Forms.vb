@@ -46,7 +46,7 @@ Namespace Foxtable
             End Get
         End Property
 
-        Friend Sub RaiseEvent1(ByVal ev As String)
+        Friend Sub RaiseFormEvent(ByVal ev As String)
             If Not Handlers.ContainsKey(ev) Then Return
             For Each h In Handlers(ev)
                 Host.CallHandler(h, New FormEventArgs(Me))
@@ -57,12 +57,12 @@ Namespace Foxtable
         Public Sub Open(Optional ByVal x As Integer = 0, Optional ByVal y As Integer = 0)
             If _opened Then Return
             _opened = True
-            RaiseEvent1("Opened")
+            RaiseFormEvent("Opened")
         End Sub
 
         Public Sub Close()
             If Not _opened Then Return
-            RaiseEvent1("Closing")
+            RaiseFormEvent("Closing")
             _opened = False
         End Sub
     End Class

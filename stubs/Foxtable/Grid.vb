@@ -40,7 +40,7 @@ Namespace Foxtable
             l.AddRange(present.Where(Function(n) Not l.Contains(n)))
             Return l
         End Function
-        Private Function Get1(ByVal name As String) As Col
+        Private Function GetCol(ByVal name As String) As Col
             If Not Grid.DataTable.Raw.Columns.Contains(name) Then Throw New ArgumentException("没有此列: " & name)
             name = Grid.DataTable.Raw.Columns(name).ColumnName
             If Not Grid.ColState.ContainsKey(name) Then Grid.ColState(name) = New Col(Grid, name)
@@ -48,12 +48,12 @@ Namespace Foxtable
         End Function
         Default Public ReadOnly Property Item(ByVal name As String) As Col
             Get
-                Return Get1(name)
+                Return GetCol(name)
             End Get
         End Property
         Default Public ReadOnly Property Item(ByVal index As Integer) As Col
             Get
-                Return Get1(Names()(index))
+                Return GetCol(Names()(index))
             End Get
         End Property
         Public Function Contains(ByVal name As String) As Boolean
@@ -68,7 +68,7 @@ Namespace Foxtable
             End Set
         End Property
         Public Function GetEnumerator() As IEnumerator(Of Col) Implements IEnumerable(Of Col).GetEnumerator
-            Return Names().Select(Function(n) Get1(n)).ToList().GetEnumerator()
+            Return Names().Select(Function(n) GetCol(n)).ToList().GetEnumerator()
         End Function
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
             Return GetEnumerator()

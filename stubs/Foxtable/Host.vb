@@ -264,7 +264,7 @@ Namespace Foxtable
                         FocusedTable.AddNew()
                     Case "edit"
                         Dim t = OO_00oOO.Tables(a(1))
-                        Select1(t, CInt(a(2)), a(3))
+                        SelectCell(t, CInt(a(2)), a(3))
                         Dim r = t.Rows(CInt(a(2)))
                         Dim e As New RowColEventArgs(t, r, t.Cols(a(3)))
                         t.DataTable.Raise("PrepareEdit", e)
@@ -275,7 +275,7 @@ Namespace Foxtable
                         End If
                     Case "select"
                         Dim t = OO_00oOO.Tables(a(1))
-                        Select1(t, CInt(a(2)), If(a.Length > 3, a(3), Nothing))
+                        SelectCell(t, CInt(a(2)), If(a.Length > 3, a(3), Nothing))
                         Dim r = If(CInt(a(2)) < t.Rows.Count, t.Rows(CInt(a(2))), Nothing)
                         t.DataTable.Raise("Click", New RowColEventArgs(t, r, t.Cols(t.ColSel)))
                     Case "tick"
@@ -319,7 +319,7 @@ Namespace Foxtable
         End Function
 
         ''' <summary>A user's click on a cell: focus, column, current row.</summary>
-        Private Sub Select1(ByVal t As Table, ByVal row As Integer, ByVal column As String)
+        Private Sub SelectCell(ByVal t As Table, ByVal row As Integer, ByVal column As String)
             FocusedTable = t
             t.SelTop = -1
             t.SelBottom = -1
